@@ -40,4 +40,20 @@ Public Class FormTests
             "Equipment size and type: 4510"}).Concat(container.Skip(7))
         Assert.Equal(expected, listed)
     End Sub
+
+    <Fact>
+    Public Sub GenerateSavesTheMessage()
+        Dim output = Path.Combine(Path.GetDirectoryName(GetType(FormTests).Assembly.Location), "..", "..", "..", "..", "vbNetBAPLIE", "FILES", "OUTPUT", "EDI_Baplie_output.edi")
+        File.Delete(output)
+        Click("btnGenerate").Close()
+        Assert.Equal(String.Join(vbCrLf, {"UNA:+.? '",
+            "UNB+UNOA:2+SENDER ID:ZZZ:A1B2C3D4E5+RECEIVER ID:ZZZ:A1B2C3D4E5+091022:0101+000023++++++1'",
+            "UNH+1+BAPLIE:D:04B:UN::A1B2C3:AA'", "BGM++2343+9'", "DTM+137:0910301200:201'", "RFF+AGO:A3893'",
+            "DTM+171:20090522:203'", "NAD+CA+HSD:LINES:306'", "CTA+AH+STOW CENTER:JOHN SMITH'", "COM+5555551234:TE'",
+            "TDT+20+RFN234++:103::MEAN TRANS++++IMONUMBER:146'", "LOC+5+DEPARTPLACE'", "LOC+61+NEXTPORTOFCALL'",
+            "DTM+178:0910301230:201'", "DTM+133:0910011230:201'", "DTM+132:0910291230:201'", "RFF+VON:VOYAGENUMBER'",
+            "LOC+147+0050302::5'", "MEA+WT++KGM:23000'", "LOC+6+WARDBED'", "LOC+12+PORTOFDISCHARGE'",
+            "LOC+83+PLACEOFDELIVERY'", "RFF+BM:1'", "EQD+CN+CONTAINER+:::2210+++5'", "NAD+CA+TSL:172:20'",
+            "UNT+24+1'", "UNZ+1+000023'", ""}), File.ReadAllText(output))
+    End Sub
 End Class
