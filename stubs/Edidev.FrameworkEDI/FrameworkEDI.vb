@@ -45,7 +45,8 @@ Public Class ediSchemas
             If line.StartsWith(".") Then
                 inSets = line.Trim() = ".SETS"
             ElseIf inSets AndAlso line.Contains("=") Then
-                Messages(line.Substring(0, line.IndexOf("="c))) = ParseSet(line.Substring(line.IndexOf("="c) + 1))
+                Dim equals = line.IndexOf("="c)
+                Messages(line.Substring(0, equals)) = ParseSet(line.Substring(equals + 1))
             End If
         Next
     End Sub
@@ -298,11 +299,10 @@ Public Class ediDocument
     ''' closes and the search goes on in the group around it. UNH starts its message's structure.
     ''' </summary>
     Private Sub Place(segment As ediDataSegment, frames As List(Of Frame))
+        Dim message As SefNode = Nothing
         If segment.ID = "UNH" Then
             frames.Clear()
-            If Schemas.Messages.ContainsKey(segment.DataElementValue(2, 1)) Then
-                frames.Add(New Frame With {.Group = Schemas.Messages(segment.DataElementValue(2, 1))})
-            End If
+            If Schemas.Messages.TryGetValue(segment.DataElementValue(2, 1), message) Then frames.Add(New Frame With {.Group = message})
         End If
         For level = frames.Count - 1 To 0 Step -1
             Dim frame = frames(level)
@@ -366,9 +366,10 @@ Public Class ediDocument
 
     ''' <summary>A terminator or release character in a value gets the release indicator before it.</summary>
     Friend Function Release(value As String) As String
+        Dim released = SegmentTerminator(0) & ElementTerminator & CompositeTerminator & ReleaseIndicator
         Dim text As New System.Text.StringBuilder
         For Each c In value
-            If (SegmentTerminator(0) & ElementTerminator & CompositeTerminator & ReleaseIndicator).Contains(c) Then
+            If released.Contains(c) Then
                 text.Append(ReleaseIndicator)
             End If
             text.Append(c)
