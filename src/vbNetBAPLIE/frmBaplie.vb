@@ -261,7 +261,7 @@ Public Class frmBaplie
                                 sRef = oSegment.DataElementValue(5)
                                 sRef = oSegment.DataElementValue(6)
                         End Select
-                        'LOOP 5 -  6
+                        'LOOP 5 -  7
                     Case "SG5", "SG6", "SG7"
                         Select Case sLoopId
                             Case "SG5"
@@ -437,8 +437,8 @@ Public Class frmBaplie
                                         sRef = oSegment.DataElementValue(1, 4)
                                         sRef = oSegment.DataElementValue(1, 5)
                                 End Select
-                                'LOOP 6
-                            Case "SG6"
+                                'LOOP 7
+                            Case "SG7"
                                 Select Case sSegmentId
                                     Case "DGS"
                                         sRef = oSegment.DataElementValue(1)
@@ -697,10 +697,11 @@ Public Class frmBaplie
         ' segment per line.
         MessageBox.Show(oDoc.GetEdiString())
 
-        ' The segment, message and interchange were created from oDoc and are released before it.
+        ' The segment, message, interchange and schemas came from oDoc and are released before it.
         oSeg.Dispose()
         oSet.Dispose()
         oInt.Dispose()
+        oSchemas.Dispose()
         oDoc.Dispose()
     End Sub
 
