@@ -27,7 +27,7 @@ Public Class frmBaplie
         Dim sLoopId As String
         Dim lArea As Integer
         Dim sRef As String
-        Dim oName As String
+        Dim sQualifier As String
 
         ' Example: with FilePath "C:\src\App\FILES\", this gives
         ' "C:\src\App\FILES\EDI\edi_baplie.edi".
@@ -101,10 +101,10 @@ Public Class frmBaplie
                                 sRef = oSegment.DataElementValue(3)
                                 sRef = oSegment.DataElementValue(4)
                             Case "DTM"
-                                oName = oSegment.DataElementValue(1, 1)
+                                sQualifier = oSegment.DataElementValue(1, 1)
                                 ' Only qualifier 137 is listed, as the document date. A DTM here
                                 ' with any other qualifier adds nothing.
-                                Select Case oName
+                                Select Case sQualifier
                                     Case "137"
                                         ListBox1.Items.Add("Document date: " & oSegment.DataElementValue(1, 2))
                                         sRef = oSegment.DataElementValue(1, 3)
@@ -190,11 +190,11 @@ Public Class frmBaplie
                                 sRef = oSegment.DataElementValue(8, 5)
                                 sRef = oSegment.DataElementValue(9)
                             Case "LOC"
-                                oName = oSegment.DataElementValue(1)
+                                sQualifier = oSegment.DataElementValue(1)
                                 ' The qualifier in element 1 picks the label: 5 for place of
                                 ' departure, 61 for next port of call. Any other LOC in SG4 is
                                 ' read past with no output.
-                                Select Case oName
+                                Select Case sQualifier
                                     Case "5"
                                         ListBox1.Items.Add("Place of departure: " & oSegment.DataElementValue(2, 1))
                                         sRef = oSegment.DataElementValue(2, 2)
@@ -226,11 +226,11 @@ Public Class frmBaplie
                                         sRef = oSegment.DataElementValue(5)
                                 End Select
                             Case "DTM"
-                                oName = oSegment.DataElementValue(1, 1)
+                                sQualifier = oSegment.DataElementValue(1, 1)
                                 ' Three qualifiers are listed: 178 actual arrival, 133 estimated
                                 ' departure and 132 estimated arrival. The date is component 2;
                                 ' component 3 is read but not shown.
-                                Select Case oName
+                                Select Case sQualifier
                                     Case "178"
                                         ListBox1.Items.Add("Arrival date actual: " & oSegment.DataElementValue(1, 2))
                                         sRef = oSegment.DataElementValue(1, 3)
@@ -278,10 +278,10 @@ Public Class frmBaplie
                                                 sRef = oSegment.DataElementValue(2, 2)
                                                 sRef = oSegment.DataElementValue(2, 3)
                                             Case 270
-                                                oName = oSegment.DataElementValue(1)
+                                                sQualifier = oSegment.DataElementValue(1)
                                                 ' At position 270 the qualifier chooses the label,
                                                 ' and only 6, 12 and 83 are listed.
-                                                Select Case oName
+                                                Select Case sQualifier
                                                     Case "6"
                                                         ListBox1.Items.Add("Ward bed: " & oSegment.DataElementValue(2, 1))
                                                     Case "12"
@@ -367,10 +367,10 @@ Public Class frmBaplie
                                         sRef = oSegment.DataElementValue(2, 2)
                                         sRef = oSegment.DataElementValue(2, 3)
                                     Case "RFF"
-                                        oName = oSegment.DataElementValue(1, 1)
+                                        sQualifier = oSegment.DataElementValue(1, 1)
                                         ' Only an RFF with qualifier BM is listed, with the number
                                         ' taken from component 2.
-                                        Select Case oName
+                                        Select Case sQualifier
                                             Case "BM"
                                                 ListBox1.Items.Add("Bill of Lading: " & oSegment.DataElementValue(1, 2))
                                                 sRef = oSegment.DataElementValue(1, 3)
